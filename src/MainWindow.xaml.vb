@@ -190,7 +190,7 @@ Public Class MainWindow
       ' It also moves the date forward so that we do not run the event as soon
       ' as we start the Scheduler.
 
-      If [Event].RepeatType = eRepeatType.None Or [Event].RepeatType = eRepeatType.OnDemand Then Exit Sub
+      If [Event].RepeatType = eRepeatType.Undefined Or [Event].RepeatType = eRepeatType.OnDemand Then Exit Sub
 
       ' If the NextEventDate is previous to Now, then the event has not run
       ' even if it has been forwarded at a previous startup

@@ -64,12 +64,6 @@ Namespace My
             End Get
         End Property
 
-        ''' <summary>
-        ''' The compiler generates a property here for each Window subclass in the project and
-        ''' routes its get and set through the two named methods.
-        ''' </summary>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", _
-            "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.Runtime.CompilerServices.CompilerGenerated()> _
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Public NotInheritable Class MyWindows
@@ -243,5 +237,15 @@ Namespace My
 
     End Module
 End Namespace
+Partial Class Application
+    ''' <summary>
+    ''' Returns information about the application's assembly.
+    ''' </summary>
+    Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        Get
+            Return New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly())
+        End Get
+    End Property
+End Class
 
 #End If

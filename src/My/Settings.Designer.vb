@@ -17,6 +17,114 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property MinimizeToSystray() As Boolean
+            Get
+                Return CType(Me("MinimizeToSystray"),Boolean)
+            End Get
+            Set
+                Me("MinimizeToSystray") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property BackupPath() As String
+            Get
+                Return CType(Me("BackupPath"),String)
+            End Get
+            Set
+                Me("BackupPath") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property ExportPath() As String
+            Get
+                Return CType(Me("ExportPath"),String)
+            End Get
+            Set
+                Me("ExportPath") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Advanced() As String
+            Get
+                Return CType(Me("Advanced"),String)
+            End Get
+            Set
+                Me("Advanced") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Autostart() As Boolean
+            Get
+                Return CType(Me("Autostart"),Boolean)
+            End Get
+            Set
+                Me("Autostart") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property UseHttpJolie() As Boolean
+            Get
+                Return CType(Me("UseHttpJolie"),Boolean)
+            End Get
+            Set
+                Me("UseHttpJolie") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>  _
+        Public Property IPAddress() As String
+            Get
+                Return CType(Me("IPAddress"),String)
+            End Get
+            Set
+                Me("IPAddress") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("8080")>  _
+        Public Property PortNum() As Integer
+            Get
+                Return CType(Me("PortNum"),Integer)
+            End Get
+            Set
+                Me("PortNum") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property UseLocalIP() As Boolean
+            Get
+                Return CType(Me("UseLocalIP"),Boolean)
+            End Get
+            Set
+                Me("UseLocalIP") = value
+            End Set
+        End Property
     End Class
 End Namespace
 

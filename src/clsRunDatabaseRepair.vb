@@ -1,0 +1,20 @@
+Public Class clsRunDatabaseRepair
+
+  Function Run(TaskData As String) As clsCommon.eReturnCode
+    Dim RetVal As clsCommon.eReturnCode = clsCommon.eReturnCode.Success
+
+    Try
+      Dim p As New clsRunProfiler(True)
+      p.Run("")
+
+      clsLogger.Log("Repairing database")
+
+      clsProfiler.RunCommandFile(New List(Of String) From {"RepairDatabase"})
+    Catch ex As Exception
+      clsError.ShowError(ex)
+    End Try
+
+    Return RetVal
+  End Function
+
+End Class
