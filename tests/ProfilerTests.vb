@@ -25,6 +25,7 @@ Public Class ProfilerTests
     If ThroughJolie Then UseJolie()
     Dim Command As String = "SelectProfile " & Guid.NewGuid.ToString
     Assert.Equal(clsCommon.eReturnCode.Success, RunTask(clsCommon.eTaskType.CommandFile, CommandFile(Command)))
+    Assert.Equal(ThroughJolie, RanThroughJolie)
     Assert.Equal(Command, LastRecorded)
   End Sub
 
@@ -36,6 +37,7 @@ Public Class ProfilerTests
     Dim Name As String = Guid.NewGuid.ToString & " {Date}.dbk"
     Dim Expected As String = TestFolder & Name.Replace("{Date}", Now.ToShortDateString.Replace("/", "-"))
     Assert.Equal(clsCommon.eReturnCode.Success, RunTask(clsCommon.eTaskType.Backup, Name, " RenameExisting"))
+    Assert.Equal(ThroughJolie, RanThroughJolie)
     Assert.True(File.Exists(Expected))
     Assert.StartsWith(String.Format("BackupAll ""{0}""", Expected), LastRecorded)
     Assert.EndsWith("RenameExisting", LastRecorded)

@@ -7,6 +7,8 @@ Imports AutoIt
 Module modHelpers
   Public Const cPort As Integer = 47312
   Public ReadOnly TestFolder As String = Path.Combine(Path.GetTempPath, "CybeTo.Tests." & Process.GetCurrentProcess.Id) & Path.DirectorySeparatorChar
+  ' Whether the last RunTask's command file went to DVD Profiler through HTTPJolie.
+  Public RanThroughJolie As Boolean
   Public ReadOnly Recorded As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Commands.txt")
 
   ''' <summary>
@@ -63,7 +65,11 @@ Module modHelpers
   Public Function RunTask(ByVal TaskType As clsCommon.eTaskType, ByVal TaskData As String, Optional ByVal BackupOptions As String = Nothing) As clsCommon.eReturnCode
     Dim Done As New Threading.ManualResetEventSlim
     Dim Direct As clsProfiler.CommandFileExecutingEventHandler = Sub(Running) If Not Running Then Done.Set()
-    Dim Jolie As clsJolie.CommandFileExecutingEventHandler = Sub(Running) If Not Running Then Done.Set()
+    Dim Jolie As clsJolie.CommandFileExecutingEventHandler = Sub(Running)
+                                                               RanThroughJolie = True
+                                                               If Not Running Then Done.Set()
+                                                             End Sub
+    RanThroughJolie = False
     AddHandler clsProfiler.CommandFileExecuting, Direct
     AddHandler clsJolie.CommandFileExecuting, Jolie
     Try

@@ -1,29 +1,19 @@
 ' Stand-in for Xceed's WPF toolkit TimePicker (not served by NuGet): a text box that holds a time
-' of day, shown in the chosen format, with only the members CybeTo uses.
+' of day, shown as a short time, with only the members CybeTo uses.
 Namespace Xceed.Wpf.Toolkit
 
   Public Enum DateTimeFormat
     ShortTime
-    LongTime
   End Enum
 
   Public Class TimePicker
     Inherits TextBox
 
     Private m_Value As DateTime?
-    Private m_Format As DateTimeFormat = DateTimeFormat.ShortTime
 
     Public Event ValueChanged As RoutedPropertyChangedEventHandler(Of Object)
 
     Public Property Format As DateTimeFormat
-      Get
-        Return m_Format
-      End Get
-      Set(value As DateTimeFormat)
-        m_Format = value
-        ShowValue()
-      End Set
-    End Property
 
     Public Property Value As DateTime?
       Get
@@ -33,19 +23,14 @@ Namespace Xceed.Wpf.Toolkit
         If Nullable.Equals(value, m_Value) Then Exit Property
         Dim OldValue As DateTime? = m_Value
         m_Value = value
-        ShowValue()
+        If Text <> Shown() Then Text = Shown()
         RaiseEvent ValueChanged(Me, New RoutedPropertyChangedEventArgs(Of Object)(OldValue, value))
       End Set
     End Property
 
     Private Function Shown() As String
-      If Not m_Value.HasValue Then Return String.Empty
-      Return If(m_Format = DateTimeFormat.ShortTime, m_Value.Value.ToShortTimeString, m_Value.Value.ToLongTimeString)
+      Return If(m_Value.HasValue, m_Value.Value.ToShortTimeString, String.Empty)
     End Function
-
-    Private Sub ShowValue()
-      If Text <> Shown() Then Text = Shown()
-    End Sub
 
     Protected Overrides Sub OnTextChanged(e As TextChangedEventArgs)
       MyBase.OnTextChanged(e)
