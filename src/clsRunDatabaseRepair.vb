@@ -9,7 +9,7 @@ Public Class clsRunDatabaseRepair
 
       clsLogger.Log("Repairing database")
 
-      clsProfiler.RunCommandFile(New List(Of String) From {"RepairDatabase"})
+      clsProfiler.RunCustom("RepairDatabase")
     Catch ex As Exception
       clsError.ShowError(ex)
     End Try

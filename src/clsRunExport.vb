@@ -14,7 +14,7 @@ Public Class clsRunExport
       clsLogger.Log(String.Format("Exporting category {0}", TaskData))
 
       Dim ExportFile As String = String.Format("{0}{1}.xml", clsSettings.ExportPath, TaskData.Trim("("c, ")"c))
-      clsProfiler.RunCommandFile(New List(Of String) From {String.Format("ExportCollectionXML ""{0}"" {1}", ExportFile, TaskData)})
+      clsProfiler.RunCustom(String.Format("ExportCollectionXML ""{0}"" {1}", ExportFile, TaskData))
     Catch ex As Exception
       clsError.ShowError(ex)
     End Try
