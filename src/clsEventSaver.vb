@@ -121,7 +121,7 @@ Public Class clsEventSaver
         Try
             ' The file must sit under Events/Event, because the XPath below is relative to the
             ' document.
-            Dim file As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\" + "PellaRa\CybeTo\" + "Events.xml"
+            Dim file As String = clsCommon.DataPath + "Events.xml"
             If IO.File.Exists(file) Then
                 Dim doc As New XmlDocument
                 doc.Load(file)
