@@ -2,8 +2,8 @@
 ' only what CybeTo asks of it:
 ' - a main window titled "DVD Profiler" (started with no command file);
 ' - runs the commands of a command file given on its command line, then ends;
-' - with /port=N, serves HTTPJolie's ping and run on 127.0.0.1 at port N: one line in, the JSON of
-'   CybeTo's TCPResult back;
+' - with /port=N, serves HTTPJolie's ping and run at port N on all of this machine's addresses
+'   (127.0.0.1 and its own): one line in, the JSON of CybeTo's TCPResult back;
 ' - "DVDProfilerOnlineSync Upload" shows the "Synchronize with DVD Profiler Online" window for a
 '   moment; "BackupAll" writes its collection file to the file named; "ExportCollectionXML"
 '   writes a category of it as XML to the file named;
@@ -38,7 +38,7 @@ Module modProfiler
 
     m_MainWindow = New Form With {.Text = "DVD Profiler"}
     If Port > 0 Then
-      Dim Listener As New TcpListener(IPAddress.Loopback, Port)
+      Dim Listener As New TcpListener(IPAddress.Any, Port)
       Listener.Start()
       Dim Server As New Threading.Thread(Sub() Serve(Listener)) With {.IsBackground = True}
       Server.Start()
