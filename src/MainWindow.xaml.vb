@@ -96,7 +96,8 @@ Public Class MainWindow
 
          m_NotifyIcon.Icon = My.Resources.ScheduleIcon
          m_NotifyIcon.ContextMenuStrip = m_NotifyStrip
-         m_NotifyIcon.Visible = False
+         ' Started minimized to the tray, StateChanged has already hidden the taskbar button.
+         m_NotifyIcon.Visible = Not Me.ShowInTaskbar
          m_NotifyIcon.Text = "CybeTo"
 
          m_NotifyIcon.BalloonTipTitle = "CybeTo"
@@ -360,6 +361,7 @@ Public Class MainWindow
          If lAutostart.GetValueNames.Contains(My.Application.Info.ProductName) Then
             mnuAutostart.IsChecked = True
          End If
+         lAutostart.Close()
 
          Dim lNewEventDisplay As ucEventDisplay
 
@@ -489,12 +491,14 @@ Public Class MainWindow
                Else
                   lCmdLine = " minimized"
                End If
-               lAutostart.SetValue(lAppName, lExePath & lCmdLine)
+               ' Quoted, so a folder with spaces is not cut at the first one.
+               lAutostart.SetValue(lAppName, """" & lExePath & """" & lCmdLine)
             Else
                ' A declined prompt unchecks the item again, so the menu matches the registry.
                mnuAutostart.IsChecked = False
             End If
          End If
+         lAutostart.Close()
 
       Catch ex As Exception
          clsError.ShowError(ex)

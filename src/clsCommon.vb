@@ -39,14 +39,14 @@ Public Class clsCommon
     Public Shared Function FormatElapsed(ByVal Elapsed As TimeSpan) As String
         Try
             Dim sb As New StringBuilder
-            ' Only the Minutes and Seconds parts are read, so hours and days are dropped. For
-            ' example, 1 h 2 min 3 s gives "2 minutes and 3 seconds".
-            Select Case Elapsed.Minutes
+            ' Hours and days are counted in the minutes. For example, 1 h 2 min 3 s gives
+            ' "62 minutes and 3 seconds".
+            Select Case Int(Elapsed.TotalMinutes)
                 Case 0
                 Case 1
                     sb.Append("1 minute and ")
                 Case Else
-                    sb.Append(String.Format("{0} minutes and ", Elapsed.Minutes))
+                    sb.Append(String.Format("{0} minutes and ", Int(Elapsed.TotalMinutes)))
             End Select
             Select Case Elapsed.Seconds
                 ' With whole minutes and no seconds this gives, for example, "2 minutes and

@@ -117,7 +117,7 @@ Public Class clsJolie
                         ' ReceiveTimeout. A timeout throws, and the handler below turns it
                         ' into cErrTimeout.
                         Response = oReader.ReadLine
-                        If String.IsNullOrEmpty(Response) And (Loops >= 1000) Then Response = cErrTimeout
+                        If String.IsNullOrEmpty(Response) And (Loops >= MaxTries) Then Response = cErrTimeout
                     End If
                     ' Closing the writer and reader also closes the shared network stream, so
                     ' each call uses its own connection.

@@ -14,7 +14,7 @@ Public Class clsRunBackup
 
     Try
       ' The handlers are attached for this run and detached in CommandFileExecuting once it
-      ' reports the profiler is no longer running.
+      ' reports the profiler is no longer running, or in the Catch below when the run fails.
       AddHandler clsJolie.CommandFileExecuting, AddressOf CommandFileExecuting
       AddHandler clsProfiler.CommandFileExecuting, AddressOf CommandFileExecuting
 
@@ -43,6 +43,8 @@ Public Class clsRunBackup
 
       m_ReturnCode = clsCommon.eReturnCode.Success
     Catch ex As Exception
+      RemoveHandler clsJolie.CommandFileExecuting, AddressOf CommandFileExecuting
+      RemoveHandler clsProfiler.CommandFileExecuting, AddressOf CommandFileExecuting
       clsError.ShowError(ex)
     End Try
 

@@ -19,6 +19,7 @@ Public Class clsRunCommandFile
 
       clsProfiler.RunCommandFile(TaskData)
     Catch ex As Exception
+      RetVal = clsCommon.eReturnCode.Failure
       clsError.ShowError(ex)
     End Try
 

@@ -15,6 +15,7 @@ Public Class clsRunCustom
 
       clsProfiler.RunCustom(TaskData)
     Catch ex As Exception
+      RetVal = clsCommon.eReturnCode.Failure
       clsError.ShowError(ex)
     End Try
 

@@ -11,6 +11,7 @@ Public Class clsRunDatabaseRepair
 
       clsProfiler.RunCustom("RepairDatabase")
     Catch ex As Exception
+      RetVal = clsCommon.eReturnCode.Failure
       clsError.ShowError(ex)
     End Try
 

@@ -13,13 +13,15 @@ Public Class clsRunExecutable
         clsLogger.Log(String.Format("Running {0}", s(0)))
 
         If s.Count = 1 Then
-          Process.Start(s(0))
+          Process.Start(s(0))?.Dispose()
         Else
-          Dim Proc As New Process
-          Proc.StartInfo.FileName = s(0)
-          Proc.StartInfo.Arguments = s(1)
-          Proc.Start()
+          Using Proc As New Process
+            Proc.StartInfo.FileName = s(0)
+            Proc.StartInfo.Arguments = s(1)
+            Proc.Start()
+          End Using
         End If
+        RetVal = clsCommon.eReturnCode.Success
       End If
     Catch ex As Exception
       clsError.ShowError(ex)

@@ -16,6 +16,7 @@ Public Class clsRunExport
       Dim ExportFile As String = String.Format("{0}{1}.xml", clsSettings.ExportPath, TaskData.Trim("("c, ")"c))
       clsProfiler.RunCustom(String.Format("ExportCollectionXML ""{0}"" {1}", ExportFile, TaskData))
     Catch ex As Exception
+      RetVal = clsCommon.eReturnCode.Failure
       clsError.ShowError(ex)
     End Try
 

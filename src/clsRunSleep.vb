@@ -11,6 +11,7 @@ Public Class clsRunSleep
       ' TaskData is a count of seconds. A non-numeric value throws and shows the error dialog.
       System.Threading.Thread.Sleep(CInt(TaskData) * 1000)
     Catch ex As Exception
+      RetVal = clsCommon.eReturnCode.Failure
       clsError.ShowError(ex)
     End Try
 

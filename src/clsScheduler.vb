@@ -51,9 +51,12 @@ Public Class clsScheduler
             For i As Integer = 0 To m_EventDict.Count - 1
                 CheckEvent(m_EventDict.Values(i))
             Next
-            m_Timer.Start()
         Catch ex As Exception
             clsError.ShowError(ex)
+        Finally
+            ' Restarted after a failed scan too. RemoveEvent drops the timer when the last event goes
+            ' during the scan.
+            m_Timer?.Start()
         End Try
     End Sub
 

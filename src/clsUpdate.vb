@@ -77,6 +77,8 @@ Public Class clsUpdate
           RetVal = True
         End If
       Loop
+      reader.Close()
+      wc.Dispose()
 
     Catch ex As Exception
       clsError.ShowError(ex)

@@ -216,6 +216,7 @@ Public Class ucEventDisplay
                 Me.txtRunEvery.Text = "Run every"
                 Me.spTime.Visibility = Windows.Visibility.Visible
             End If
+            Me.CheckDate(Me.pickDate.SelectedDate.Value, Me.pickTime.Value.Value)
         Catch Ex As System.Exception
             clsError.ShowError(Ex)
         End Try

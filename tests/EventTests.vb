@@ -79,6 +79,48 @@ Public Class EventTests
   End Sub
 
   <Fact>
+  Public Sub SchedulerGoesOnWhenAnEventIsRemovedAsItIsSent()
+    If Now.Second > 40 Then Threading.Thread.Sleep((61 - Now.Second) * 1000)
+    Dim Events As clsEvent() = {New clsEvent With {.EventTime = Now, .NextEventDate = Today},
+                                New clsEvent With {.EventTime = Now, .NextEventDate = Today}}
+    Dim Sent As New Concurrent.ConcurrentQueue(Of clsEvent)
+    ' As when the user deletes the event from the list while the scheduler looks through it.
+    Dim Handler As clsScheduler.SentToExecutorEventHandler = Sub(evnt)
+                                                               Sent.Enqueue(evnt)
+                                                               clsScheduler.RemoveEvent(evnt.ID)
+                                                             End Sub
+    AddHandler clsScheduler.SentToExecutor, Handler
+    Try
+      For Each evnt As clsEvent In Events
+        clsScheduler.AddEvent(evnt)
+      Next
+      Dim Waited As New Stopwatch
+      Waited.Start()
+      Do Until Sent.Count = 2 OrElse Waited.ElapsedMilliseconds > 15000
+        Threading.Thread.Sleep(100)
+      Loop
+      Assert.Equal(2, Sent.Count)
+    Finally
+      RemoveHandler clsScheduler.SentToExecutor, Handler
+      For Each evnt As clsEvent In Events
+        clsScheduler.RemoveEvent(evnt.ID)
+      Next
+    End Try
+  End Sub
+
+  <Fact>
+  Public Sub ExecutorGoesOnAfterAnEventWhoseTaskFails()
+    Dim Marker As String = TestFolder & Guid.NewGuid.ToString
+    Dim Failing As New clsEvent
+    Failing.Tasks.Add(NewTask(clsCommon.eTaskType.Sleep, "not a number"))
+    Dim Following As New clsEvent
+    Following.Tasks.Add(NewTask(clsCommon.eTaskType.Executable, "/usr/bin/touch|" & Marker))
+    clsExecutor.AddEvent(Failing)
+    clsExecutor.AddEvent(Following)
+    WaitForFile(Marker)
+  End Sub
+
+  <Fact>
   Public Sub RunningAnEventRunsItsTasksInOrder()
     Dim Marker As String = TestFolder & Guid.NewGuid.ToString
     Dim Missing As String = TestFolder & "missing.exe"
@@ -96,6 +138,7 @@ Public Class EventTests
     Assert.Equal(2, Lines.Length)
     Assert.EndsWith("Sleeping 1 seconds", Lines(0))
     Assert.EndsWith("Running /usr/bin/touch", Lines(1))
+    Assert.Equal(clsCommon.eReturnCode.Success, evnt.Tasks(2).Run)
   End Sub
 
   <Fact>

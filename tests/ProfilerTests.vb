@@ -95,6 +95,20 @@ Public Class ProfilerTests
     clsSettings.PortNum = cPort + 1
     Assert.False(clsJolie.Ping)
     Assert.False(clsCommon.HTTPJolieAvailable)
+    ' One that takes the command and closes without an answer has timed out.
+    Dim Silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, cPort + 1)
+    Silent.Start()
+    Silent.BeginAcceptTcpClient(Sub(Accepted)
+                                  Using Client As Net.Sockets.TcpClient = Silent.EndAcceptTcpClient(Accepted)
+                                    Client.GetStream.Read(New Byte(1023) {}, 0, 1024)
+                                  End Using
+                                End Sub, Nothing)
+    Try
+      Assert.False(clsJolie.Ping)
+      Assert.Contains("HTTPJolie response timed out", LogText)
+    Finally
+      Silent.Stop()
+    End Try
   End Sub
 
   <Fact>

@@ -37,7 +37,7 @@ Public Class SettingsAndLogTests
   <Theory>
   <InlineData(0, "less than a second!")>
   <InlineData(61, "1 minute and 1 second")>
-  <InlineData(3723, "2 minutes and 3 seconds")>
+  <InlineData(3723, "62 minutes and 3 seconds")>
   Public Sub ElapsedTimeInTheLogIsInMinutesAndSeconds(ByVal Seconds As Integer, ByVal Expected As String)
     Assert.Equal(Expected, clsCommon.FormatElapsed(TimeSpan.FromSeconds(Seconds)))
   End Sub

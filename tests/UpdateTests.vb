@@ -12,9 +12,6 @@ Public Class UpdateTests
   Private Shared ReadOnly Server As Threading.Thread = ServeVersionFile()
 
   Private Shared Function ServeVersionFile() As Threading.Thread
-    ' CheckUpdate reads the file to its end but never closes it, and Mono only hands the
-    ' connection back on a close, so each check holds one of the proxy's connections.
-    ServicePointManager.DefaultConnectionLimit = 10
     Dim Listener As New HttpListener
     Listener.Prefixes.Add("http://*:" & cUpdatePort & "/")
     Listener.Start()

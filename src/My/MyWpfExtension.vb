@@ -73,8 +73,8 @@ Namespace My
                 ' property is set to Nothing.
                 If instance Is Nothing Then
                     If Not s_WindowBeingCreated Is Nothing Then
-                        ' The type is recorded before construction. If it is already recorded on
-                        ' this thread, a constructor is reaching its own property, which would
+                        ' The type is recorded while it is constructed. If it is already recorded
+                        ' on this thread, a constructor is reaching its own property, which would
                         ' recurse, so the call throws instead.
                         If s_WindowBeingCreated.ContainsKey(GetType(T)) Then
                             Throw New Global.System.InvalidOperationException("The window cannot be accessed via My.Windows from the Window constructor.")
@@ -83,7 +83,11 @@ Namespace My
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
