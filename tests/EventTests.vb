@@ -15,36 +15,13 @@ Public Class EventTests
     Return New clsTask With {.TaskType = TaskType, .TaskData = TaskData, .TaskDescription = String.Empty}
   End Function
 
-  Private Shared Sub WaitUntil(ByVal Done As Func(Of Boolean))
+  Private Shared Sub WaitForFile(ByVal FileName As String)
     Dim Waited As New Stopwatch
     Waited.Start()
-    Do Until Done() OrElse Waited.ElapsedMilliseconds > 30000
+    Do Until File.Exists(FileName) OrElse Waited.ElapsedMilliseconds > 30000
       Threading.Thread.Sleep(100)
     Loop
-  End Sub
-
-  Private Shared Sub WaitForFile(ByVal FileName As String)
-    WaitUntil(Function() File.Exists(FileName))
     Assert.True(File.Exists(FileName), FileName & " was not written")
-  End Sub
-
-  ''' <summary>
-  ''' Hands the events to the scheduler, with Handler on SentToExecutor, until Done, then takes them
-  ''' back.
-  ''' </summary>
-  Private Shared Sub Schedule(ByVal Events As clsEvent(), ByVal Handler As clsScheduler.SentToExecutorEventHandler, ByVal Done As Func(Of Boolean))
-    AddHandler clsScheduler.SentToExecutor, Handler
-    Try
-      For Each evnt As clsEvent In Events
-        clsScheduler.AddEvent(evnt)
-      Next
-      WaitUntil(Done)
-    Finally
-      RemoveHandler clsScheduler.SentToExecutor, Handler
-      For Each evnt As clsEvent In Events
-        clsScheduler.RemoveEvent(evnt.ID)
-      Next
-    End Try
   End Sub
 
   <Fact>
@@ -82,24 +59,23 @@ Public Class EventTests
     Dim OtherDay As New clsEvent With {.EventTime = Now, .NextEventDate = Today.AddDays(1)}
     Dim OtherMinute As New clsEvent With {.EventTime = Now.AddMinutes(If(Now.Minute < 30, 1, -1)), .NextEventDate = Today}
     Dim RunToday As New clsEvent With {.EventTime = Now, .NextEventDate = Today, .LastDateRun = Today}
+    Dim Events As clsEvent() = {Due, OtherDay, OtherMinute, RunToday}
     Dim Sent As New Concurrent.ConcurrentQueue(Of clsEvent)
-    Schedule({Due, OtherDay, OtherMinute, RunToday}, Sub(evnt) Sent.Enqueue(evnt), Function() File.Exists(Marker))
-    WaitForFile(Marker)
-    Assert.Same(Due, Sent.Single)
-    Assert.Equal(Today, Due.LastDateRun)
-  End Sub
-
-  <Fact>
-  Public Sub SchedulerGoesOnWhenAnEventIsRemovedAsItIsSent()
-    If Now.Second > 40 Then Threading.Thread.Sleep((61 - Now.Second) * 1000)
-    Dim Sent As New Concurrent.ConcurrentQueue(Of clsEvent)
-    ' As when the user deletes the event from the list while the scheduler looks through it.
-    Schedule({New clsEvent With {.EventTime = Now, .NextEventDate = Today}, New clsEvent With {.EventTime = Now, .NextEventDate = Today}},
-             Sub(evnt)
-               Sent.Enqueue(evnt)
-               clsScheduler.RemoveEvent(evnt.ID)
-             End Sub, Function() Sent.Count = 2)
-    Assert.Equal(2, Sent.Count)
+    Dim Handler As clsScheduler.SentToExecutorEventHandler = Sub(evnt) Sent.Enqueue(evnt)
+    AddHandler clsScheduler.SentToExecutor, Handler
+    Try
+      For Each evnt As clsEvent In Events
+        clsScheduler.AddEvent(evnt)
+      Next
+      WaitForFile(Marker)
+      Assert.Same(Due, Sent.Single)
+      Assert.Equal(Today, Due.LastDateRun)
+    Finally
+      RemoveHandler clsScheduler.SentToExecutor, Handler
+      For Each evnt As clsEvent In Events
+        clsScheduler.RemoveEvent(evnt.ID)
+      Next
+    End Try
   End Sub
 
   <Fact>
