@@ -7,40 +7,24 @@ Public Class clsEvent
 
 #Region "Properties"
   Public Property Enabled As Boolean = True
-#End Region
 
-#Region "Properties"
   Public Property RepeatType() As clsCommon.eRepeatType = clsCommon.eRepeatType.Undefined
-#End Region
 
-#Region "Properties"
   Public Property RepeatOccurence() As Integer = 1
-#End Region
 
-#Region "Properties"
   Public Property EventTime() As DateTime
-#End Region
 
-#Region "Properties"
   Public Property NextEventDate() As DateTime
-#End Region
 
-#Region "Properties"
   Public Property EventName() As String
-#End Region
 
-#Region "Properties"
   Public Property Tasks() As New List(Of clsTask)
-#End Region
 
-#Region "Properties"
   ''' <summary>
   ''' A new Guid for each instance unless a stored value is assigned.
   ''' </summary>
   Public Property ID() As Guid = System.Guid.NewGuid
-#End Region
 
-#Region "Properties"
   ''' <summary>
   ''' Defaults to 1 January 1900 until a real run date is stored.
   ''' </summary>

@@ -7,21 +7,13 @@ Public Class clsTask
 
 #Region "Properties"
   Public Property TaskType() As clsCommon.eTaskType = clsCommon.eTaskType.CommandFile
-#End Region
 
-#Region "Properties"
   Public Property TaskData() As String
-#End Region
 
-#Region "Properties"
   Public Property BackupOptions() As String
-#End Region
 
-#Region "Properties"
   Public Property TaskDescription() As String
-#End Region
 
-#Region "Properties"
   Public ReadOnly Property ID() As Guid = System.Guid.NewGuid
 #End Region
 
