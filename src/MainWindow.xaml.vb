@@ -352,7 +352,7 @@ Public Class MainWindow
             clsCommon.HTTPJolieAvailable = True
          End If
 
-         Call CheckHttpJulie()
+         Call CheckHttpJolie()
 
          AddHandler clsJolie.Message, AddressOf JolieMessage
          AddHandler clsJolie.CommandFileExecuting, AddressOf CommandFileExecuting
@@ -540,7 +540,7 @@ Public Class MainWindow
       Dim lSettings As New winSettings
       lSettings.ShowDialog()
       ' The settings dialog may change UseHttpJolie, so the label is refreshed afterwards.
-      Call CheckHttpJulie()
+      Call CheckHttpJolie()
 
    End Sub
    Private Sub mnuSystray_Click(sender As Object, e As RoutedEventArgs)
@@ -619,7 +619,7 @@ Public Class MainWindow
    ''' <summary>
    ''' This reflects only the UseHttpJolie setting, not the result of the ping.
    ''' </summary>
-   Private Sub CheckHttpJulie()
+   Private Sub CheckHttpJolie()
       Try
          If clsSettings.UseHttpJolie Then
             txtJolie.Text = "HTTPJolie will be used"

@@ -44,12 +44,12 @@ Public Class winError
 
     Private Sub btnEmail_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btnEmail.Click
         Try
-            Dim s1 As String = "support@scheduler.example"
-            Dim s2 As String = String.Format("Error in {0}", txtProgram.Text)
-            Dim s3 As String
+            Dim Address As String = "support@scheduler.example"
+            Dim Subject As String = String.Format("Error in {0}", txtProgram.Text)
+            Dim Body As String
             ' In a mailto body, %0D%0A is an encoded CR LF line break.
-            s3 = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbLf, "%0D%0A"))
-            System.Diagnostics.Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", s1, s2, s3))
+            Body = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbLf, "%0D%0A"))
+            System.Diagnostics.Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", Address, Subject, Body))
 
         Catch ex As Exception
             Windows.MessageBox.Show("Unable to create email")

@@ -206,7 +206,7 @@ Public Class winTaskEdit
 
     Dim list As New List(Of String)
     ' Get the unchecked checkboxes
-    Dim key As String
+    Dim options As String
     ' Tags of unchecked boxes, space-joined after a leading space; with only the rename box
     ' checked the result is " RenameExisting".
     For Each chk As CheckBox In wrpOptions.Children
@@ -217,23 +217,23 @@ Public Class winTaskEdit
         If chk.IsChecked Then list.Add("RenameExisting")
       End If
     Next
-    key = String.Join(separator:=" ", list.ToArray)
+    options = String.Join(separator:=" ", list.ToArray)
 
-    Return " " & key
+    Return " " & options
   End Function
 
   Private Sub InitializeBackupCheckboxes(ByVal BackupOptions As String)
     ' Trim drops the leading space GetBackupOptions adds; otherwise the first token is empty and
     ' would match the untagged rename box.
-    For Each option1 As String In BackupOptions.Trim.Split(CChar(" "))
+    For Each BackupOption As String In BackupOptions.Trim.Split(CChar(" "))
       For Each chk As CheckBox In wrpOptions.Children
         ' Each listed tag unchecks its box, the reverse of GetBackupOptions.
-        If chk.Tag = option1 Then
+        If chk.Tag = BackupOption Then
           chk.IsChecked = False
           Exit For
         End If
       Next
-      If option1 = "RenameExisting" Then chkRename.IsChecked = True
+      If BackupOption = "RenameExisting" Then chkRename.IsChecked = True
     Next
   End Sub
 

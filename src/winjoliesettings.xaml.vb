@@ -22,25 +22,25 @@ Class winJolieSettings
     End Sub
 
     Private Sub btnOK_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles btnOK.Click
-        Dim mylist As New System.Collections.Generic.List(Of String)
+        Dim Errors As New System.Collections.Generic.List(Of String)
         Try
             Dim IpAddr As IPAddress = Nothing
             If Not IPAddress.TryParse(txtIpAddress.Text, IpAddr) Then
-                mylist.Add("Invalid IP Address")
+                Errors.Add("Invalid IP Address")
             End If
             ' IsNumeric accepts text such as "80.6", which CInt rounds to 81; values beyond the
             ' Integer range make CInt throw and leave the dialog open.
             If Not IsNumeric(txtPortNum.Text) Then
-                mylist.Add("Port number must be numeric")
+                Errors.Add("Port number must be numeric")
             End If
-            If mylist.Count = 0 Then
+            If Errors.Count = 0 Then
                 clsSettings.IPAddress = txtIpAddress.Text
                 clsSettings.PortNum = CInt(txtPortNum.Text)
                 clsSettings.UseHttpJolie = chkUseJolie.IsChecked.Value
                 clsSettings.UseLocalIP = chkUseLocalIP.IsChecked.Value
                 Me.DialogResult = True
             Else
-                MessageBox.Show(String.Format("Error: {0}", String.Join(", ", mylist.ToArray)))
+                MessageBox.Show(String.Format("Error: {0}", String.Join(", ", Errors.ToArray)))
             End If
         Catch ex As Exception
             clsError.ShowError(ex)
