@@ -87,7 +87,7 @@ Public Class clsEventSaver
         Return xmlEvent
     End Function
 
-    Private Shared Function BuildTaskNode(ByVal Task As clsTask, ByVal doc As XmlDocument)
+    Private Shared Function BuildTaskNode(ByVal Task As clsTask, ByVal doc As XmlDocument) As XmlNode
         Dim xmlTask As XmlElement = Nothing
         Try
             xmlTask = doc.CreateNode(XmlNodeType.Element, "Task", String.Empty)

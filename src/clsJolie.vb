@@ -79,8 +79,8 @@ Public Class clsJolie
                 m_TcpClient.ReceiveTimeout = 1200
             End If
             Try
-                Dim oWriter As New StreamWriter(CType(m_TcpClient.GetStream, Stream))
-                Dim oReader As New StreamReader(CType(m_TcpClient.GetStream, Stream))
+                Dim oWriter As New StreamWriter(m_TcpClient.GetStream)
+                Dim oReader As New StreamReader(m_TcpClient.GetStream)
 
                 oReader.DiscardBufferedData()
                 ' Without AutoFlush the command would stay in the writer's buffer while the

@@ -9,7 +9,7 @@ Public Class clsRunBackup
 #End Region
 
 #Region "Methods"
-  Function Run(ByVal TaskData As String, ByVal BackupOptions As String) As Integer
+  Function Run(ByVal TaskData As String, ByVal BackupOptions As String) As clsCommon.eReturnCode
     m_ReturnCode = clsCommon.eReturnCode.Failure
 
     Try
@@ -32,7 +32,6 @@ Public Class clsRunBackup
       clsLogger.Log(String.Format("Running backup to {0}", m_BackupName))
 
       Dim profilerCommands As New List(Of String)
-      Dim folderName As String = String.Format("{0}{1}", clsSettings.BackupPath, m_BackupName)
 
       ' BackupPath is joined directly to the name, so it needs its trailing separator.
       profilerCommands.Add(String.Format("BackupAll ""{0}{1}"" {2}", clsSettings.BackupPath, m_BackupName, BackupOptions))

@@ -36,7 +36,7 @@ Public Class clsRunUpload
         RetVal = clsCommon.eReturnCode.Success
       Else
         RetVal = clsCommon.eReturnCode.Failure
-        clsLogger.Log(String.Format("Upload seems to have failed."))
+        clsLogger.Log("Upload seems to have failed.")
       End If
 
     Catch ex As Exception

@@ -12,8 +12,7 @@ Public Class winSettings
                 .AllowCreate = True
                 .Description = "Select directory for backup"
                 'Display the dialog
-                Dim blnResult As Boolean = .ShowDialog()
-                If blnResult Then
+                If .ShowDialog() Then
                     'If the result of the display is OK, get the selected path
                     txtBackupPath.Text = .SelectedFolder & "\"
                 End If
@@ -39,8 +38,7 @@ Public Class winSettings
                 .AllowCreate = True
                 .Description = "Select directory for XML export"
                 'Display the dialog
-                Dim blnResult As Boolean = .ShowDialog()
-                If blnResult Then
+                If .ShowDialog() Then
                     'If the result of the display is OK, get the selected path
                     txtExportPath.Text = .SelectedFolder & "\"
                 End If

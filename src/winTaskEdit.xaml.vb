@@ -117,7 +117,7 @@ Public Class winTaskEdit
 
       ' Upload, Export, ExitProfiler and Repair have no settings group, so all groups stay hidden
       ' for them.
-      Select Case CStr(rbo.Name)
+      Select Case rbo.Name
           Case rboBackup.Name
               gbxBackup.Visibility = Visibility.Visible
           Case rboCommandFile.Name
@@ -225,7 +225,7 @@ Public Class winTaskEdit
   Private Sub InitializeBackupCheckboxes(ByVal BackupOptions As String)
     ' Trim drops the leading space GetBackupOptions adds; otherwise the first token is empty and
     ' would match the untagged rename box.
-    For Each BackupOption As String In BackupOptions.Trim.Split(CChar(" "))
+    For Each BackupOption As String In BackupOptions.Trim.Split(" "c)
       For Each chk As CheckBox In wrpOptions.Children
         ' Each listed tag unchecks its box, the reverse of GetBackupOptions.
         If chk.Tag = BackupOption Then
