@@ -427,10 +427,10 @@ Public Class MainWindow
    Private Sub MainWindow_PreviewKeyUp(sender As Object, e As Input.KeyEventArgs) Handles Me.PreviewKeyUp
       Try
          ' Check if Ctrl-1 to Ctrl-9
-         If My.Computer.Keyboard.CtrlKeyDown AndAlso e.Key > 34 AndAlso e.Key <= 43 Then
-            ' WPF Key values D1 to D9 run from 35 to 43, so subtracting 34 gives the event number:
-            ' Ctrl+3 is Key.D3 (37), which gives 3.
-            Dim lEventNumber As Integer = Val(e.Key) - 34
+         If My.Computer.Keyboard.CtrlKeyDown AndAlso e.Key >= Input.Key.D1 AndAlso e.Key <= Input.Key.D9 Then
+            ' WPF Key values D1 to D9 follow D0, so subtracting D0 gives the event number:
+            ' Ctrl+3 is Key.D3, which gives 3.
+            Dim lEventNumber As Integer = e.Key - Input.Key.D0
             ' Numbers beyond the number of listed events are ignored.
             If lEventNumber <= lstEvents.Items.Count Then
                ' The run happens on the timer tick after the key handler has returned; the tag

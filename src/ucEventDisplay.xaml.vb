@@ -86,10 +86,10 @@ Public Class ucEventDisplay
                 Me.cboRepeateType.SelectedIndex = .RepeatType
 
                 ' Other types rely on the XAML defaults for the visible count and time panel.
-                If (Me.cboRepeateType.SelectedIndex = 0) Then
+                If (Me.cboRepeateType.SelectedIndex = clsCommon.eRepeatType.Once) Then
                     Me.numRecurrence.Visibility = Windows.Visibility.Hidden
                     Me.txtRunEvery.Text = "Run"
-                ElseIf Me.cboRepeateType.SelectedIndex = 4 Then
+                ElseIf Me.cboRepeateType.SelectedIndex = clsCommon.eRepeatType.OnDemand Then
                     Me.numRecurrence.Visibility = Windows.Visibility.Hidden
                     Me.spTime.Visibility = Windows.Visibility.Hidden
                     Me.txtRunEvery.Text = "Run"
@@ -180,7 +180,7 @@ Public Class ucEventDisplay
             Dim EventDateTime As Date = NextDate + EventTime.TimeOfDay
             ' A Continuous event has no due time, so it is always tinted light blue and never
             ' marked overdue in pink.
-            If Me.cboRepeateType.SelectedIndex = 4 Then
+            If Me.cboRepeateType.SelectedIndex = clsCommon.eRepeatType.OnDemand Then
                 Me.Background = New BrushConverter().ConvertFromString("#DAF1F7")
             ElseIf (EventDateTime < Now) Then
                 Me.Background = Brushes.Pink
@@ -200,11 +200,11 @@ Public Class ucEventDisplay
     Private Sub cboRepeateType_SelectionChanged(sender As Object, e As SelectionChangedEventArgs)
         Try
             Me.Event.RepeatType = Me.cboRepeateType.SelectedIndex
-            If (Me.cboRepeateType.SelectedIndex = 0) Then
+            If (Me.cboRepeateType.SelectedIndex = clsCommon.eRepeatType.Once) Then
                 Me.numRecurrence.Visibility = Windows.Visibility.Hidden
                 Me.txtRunEvery.Text = "Run"
                 Me.spTime.Visibility = Windows.Visibility.Visible
-            ElseIf Me.cboRepeateType.SelectedIndex = 4 Then
+            ElseIf Me.cboRepeateType.SelectedIndex = clsCommon.eRepeatType.OnDemand Then
                 ' Continuous events drop their date. Nothing here is Date's default value, and
                 ' pickDate is not updated.
                 Me.Event.NextEventDate = Nothing
